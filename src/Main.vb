@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Text
 Imports System.Math
-Imports System.Threading
 Imports DxLibDLL
 Imports DxLibDLL.DX
 Module Main

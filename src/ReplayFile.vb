@@ -51,7 +51,7 @@ Public Class ReplayFile
                 Main.Px = bux
                 Main.Py = buy
                 If (bubo = True) Then
-                    If FPS.LR = False Then
+                    If FPS.FacingRight = False Then
                         AddDrawing(7, 0, 0, 0, 0, 0, 0, 0, 0)
                     Else
                         AddDrawing(19, 0, 0, 0, 0, 0, 0, 0, 0)
@@ -63,7 +63,7 @@ Public Class ReplayFile
                 Main.Px = CSng(bu(0))
                 Main.Py = CSng(bu(1))
                 If (CBool(bu(2)) = True) Then
-                    If FPS.LR = False Then
+                    If FPS.FacingRight = False Then
                         AddDrawing(7, 0, 0, 0, 0, 0, 0, 0, 0)
                     Else
                         AddDrawing(19, 0, 0, 0, 0, 0, 0, 0, 0)

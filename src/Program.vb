@@ -1,0 +1,6 @@
+Module Program
+    <STAThread>
+    Sub Main()
+        RunGame()
+    End Sub
+End Module
