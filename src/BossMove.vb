@@ -412,12 +412,12 @@ Module BossMove
             Case 5, 6
                 If Not fine.LibertyBoolean1 Then
                     DrawingX(i) += 0.5
-                    If DrawingY(i) >= 640 - height Then
+                    If DrawingX(i) >= 640 - height Then
                         fine.LibertyBoolean1 = True
                     End If
                 Else
                     DrawingX(i) -= 0.5
-                    If DrawingY(i) <= 300 Then
+                    If DrawingX(i) <= 300 Then
                         fine.LibertyBoolean1 = False
                     End If
                 End If
