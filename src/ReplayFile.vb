@@ -35,6 +35,8 @@ Public Class ReplayFile
             bux = -1
             buy = -1
         End If
+        ' Recording and playback both start the random sequence from the seed the file holds.
+        Rng = New Random(RandomSeed)
     End Sub
     '１フレーム分の処理を行う
     Public Sub NextFrame(Optional px As Integer = 0, Optional py As Integer = 0, Optional shot As Boolean = False, Optional fight As Integer = 0)
