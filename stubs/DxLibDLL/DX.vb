@@ -18,6 +18,7 @@ Public Class DX
 
     Private Shared window As Form
     Private Shared closed As Boolean
+    Private Shared dialogOpen As Boolean
     Private Shared ReadOnly shown As Stopwatch = Stopwatch.StartNew()
     Private Shared ReadOnly screen As New Bitmap(640, 480)
     Private Shared ReadOnly canvas As Graphics = Graphics.FromImage(screen)
@@ -52,6 +53,8 @@ Public Class DX
             AddHandler window.MouseDown, Sub(s, e) mouseDown = True
             AddHandler window.MouseUp, Sub(s, e) mouseDown = False
             AddHandler window.FormClosed, Sub(s, e) closed = True
+            ' A dialog of the game's own, such as an input box, takes the keys while it is open.
+            AddHandler window.LostFocus, Sub(s, e) dialogOpen = Application.OpenForms.Count > 1
             window.Show()
         End If
         Return 0
@@ -81,6 +84,10 @@ Public Class DX
     Private Shared Sub Show()
         If window Is Nothing OrElse closed OrElse shown.ElapsedMilliseconds < 15 Then Return
         shown.Restart()
+        If dialogOpen AndAlso Application.OpenForms.Count = 1 Then
+            dialogOpen = False
+            window.Focus()
+        End If
         Using g As Graphics = window.CreateGraphics()
             g.DrawImage(screen, window.ClientRectangle)
         End Using
