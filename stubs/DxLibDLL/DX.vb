@@ -65,9 +65,9 @@ Public Class DX
         Return 0
     End Function
 
-    ''' <summary>Shows the screen and handles the window's messages; -1 once it is closed.</summary>
+    ''' <summary>Handles the window's messages; -1 once it is closed.</summary>
     Public Shared Function ProcessMessage() As Integer
-        Show()
+        If window IsNot Nothing AndAlso Not closed Then Application.DoEvents()
         Return If(closed, -1, 0)
     End Function
 
@@ -80,7 +80,11 @@ Public Class DX
         Loop
     End Function
 
-    ''' <summary>At most every 15 ms, so showing the image doesn't set the frame rate.</summary>
+    ''' <summary>
+    ''' Shows the screen and handles the window's messages, at most every 15 ms. Only WaitTimer shows
+    ''' it: sending the image to the display takes several milliseconds, which then fall within the
+    ''' game's own waits.
+    ''' </summary>
     Private Shared Sub Show()
         If window Is Nothing OrElse closed OrElse shown.ElapsedMilliseconds < 15 Then Return
         shown.Restart()
