@@ -45,6 +45,19 @@ Friend Module Game
         GetType(DX).GetField("mouseDown", Members).SetValue(Nothing, down)
     End Sub
 
+    ''' <summary>
+    ''' Holds the mouse button at (x, y) until the condition holds, then lets it go. It is set again
+    ''' while waiting, in case the window saw the real pointer meanwhile.
+    ''' </summary>
+    Function Click(x As Integer, y As Integer, condition As Func(Of Boolean)) As Boolean
+        Dim done As Boolean = Until(Function()
+                                        Mouse(x, y, True)
+                                        Return condition()
+                                    End Function)
+        Mouse(0, 0, False)
+        Return done
+    End Function
+
     Function DataPath(ParamArray names() As String) As String
         Return Path.Combine({AppPath(), "Data"}.Concat(names).ToArray())
     End Function
@@ -150,9 +163,7 @@ Friend Class GameRun
     ''' <summary>Clicks Start on the title menu and holds Space through the slides until stage 1 plays.</summary>
     Sub ToStage()
         Assert.True(Until(Function() GetValue(Of Boolean)("NoDrawHP")), "title menu")
-        Mouse(285, 305, True)
-        Assert.True(Until(Function() Not GetValue(Of Boolean)("NoDrawHP")), "menu left")
-        Mouse(0, 0, False)
+        Assert.True(Click(285, 305, Function() Not GetValue(Of Boolean)("NoDrawHP")), "menu left")
         Hold(DX.KEY_INPUT_SPACE)
         Assert.True(Until(Function() GetValue(Of Integer)("RetryNum") = 5, 60), "stage 1")
         Release(DX.KEY_INPUT_SPACE)

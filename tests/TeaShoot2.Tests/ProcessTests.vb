@@ -21,8 +21,9 @@ Public Class ProcessTests
         Return game
     End Function
 
+    ''' <summary>Ends with the pointer off the game's windows, so that none of this process's sees it.</summary>
     Private Shared Sub Xdotool(arguments As String)
-        Process.Start("xdotool", arguments).WaitForExit()
+        Process.Start("xdotool", arguments & " mousemove 1000 700").WaitForExit()
     End Sub
 
     <Fact>
