@@ -83,6 +83,7 @@ Module Main
     ''' loading.
     ''' </summary>
     Public Config(ConfigArr, 0) As String
+    Public DrawingNum As Integer = 500
     ''' <summary>
     ''' Per-drawing slots 0..DrawingNum, all arrays indexed alike. AddDrawing never hands out slot
     ''' 0, so BossAddress 0 means no boss.
@@ -141,7 +142,6 @@ Module Main
     ''' Default seed, replaced by RandomSeed in GameConfig.dat.
     ''' </summary>
     Public RandomSeed As Integer = 1000
-    Public DrawingNum As Integer = 500
     <STAThread>
     Sub RunGame()
 Restart:
