@@ -85,8 +85,10 @@ Public Class FlowTests
 
     <Fact>
     Public Sub SixLostLivesShowTheGameOverScreenAndRetryRestarts()
+        Dim before As String() = Directory.GetFiles(DataPath("Replay"), "Replay*.dat")
         Using game As New GameRun()
             game.ToStage()
+            Dim recording As String = Directory.GetFiles(DataPath("Replay"), "Replay*.dat").Except(before).Single()
             For lives As Integer = 4 To -1 Step -1
                 Php = 0
                 Dim left As Integer = lives
@@ -96,6 +98,9 @@ Public Class FlowTests
             Assert.True(Until(Function() Slots(125).Count = 1 AndAlso Slots(127).Count = 1))
             Assert.True(Click(290, 305, Function() Slots(125).Count = 0))
             Assert.True(Until(Function() Slots(118).Count = 1 AndAlso GetValue(Of Boolean)("NoDrawHP")))
+            ' The restart closed the game's recording: nothing holds the file open any more.
+            File.Open(recording, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
+            File.Delete(recording)
         End Using
     End Sub
 
@@ -105,7 +110,7 @@ Public Class FlowTests
         Dim shipped As String = File.ReadAllText(settings)
         File.WriteAllText(settings, String.Join(vbCrLf, "RandomSeed/77", "DisplayMagnification/1.5", "FullScreenScalingMode/2", "DefaultWaitNum/26",
             "MaxFPS/300", "DrawingNum/300", "WindowMode/0", "DeveloperPassWord/11851192", "AlwaysMiniDraw/1", "VelvetyScreen/1",
-            "AlwaysRunFlag/1", "Randoming/1", "", "MaxFPS/unread"))
+            "AlwaysRunFlag/1", "Randoming/1", "Volume/unknown", "", "MaxFPS/unread"))
         Try
             Using game As New GameRun()
                 Assert.True(Until(Function() GetValue(Of Boolean)("NoDrawHP")))
@@ -121,6 +126,15 @@ Public Class FlowTests
                 Assert.Equal(-0.3, CDbl(Config(5, 1)), 3)
                 Assert.NotEqual(0, StandIn(Of Integer)("alwaysRun"))
                 Assert.True(GetValue(Of Boolean)("Randoming"))
+                ' Both flags are logged to ErrorReport.log, which the game may be writing meanwhile.
+                Dim report As String = Path.Combine(AppPath(), "ErrorReport.log")
+                Assert.True(Until(Function()
+                                      If Not File.Exists(report) Then Return False
+                                      Using log As New StreamReader(New FileStream(report, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+                                          Dim text As String = log.ReadToEnd()
+                                          Return text.Contains("Warning5:RandomingIsNotRecommendation") AndAlso text.Contains("Warning6:")
+                                      End Using
+                                  End Function, 5))
                 ' AlwaysMiniDraw sets MiniDraw; the FPS tuning may clear it again within MaxFPS ± 10.
                 Assert.True(GetValue(Of Boolean)("MiniDraw") OrElse Math.Abs(FPS.FPSnum - 300) <= 10)
             End Using
