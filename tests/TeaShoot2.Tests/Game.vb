@@ -147,17 +147,34 @@ Friend Module Game
     End Function
 End Module
 
-''' <summary>Runs RunGame on its own thread, as Sub Main does, until disposed.</summary>
+''' <summary>
+''' Runs RunGame until disposed. One thread runs every game, as Sub Main's does, so that it owns the
+''' stand-in's window and handles its events; disposing aborts the game and the thread waits for the next.
+''' </summary>
 Friend Class GameRun
     Implements IDisposable
-    Private ReadOnly runner As New Thread(AddressOf Main.RunGame) With {.IsBackground = True}
+    Private Shared ReadOnly games As New Concurrent.BlockingCollection(Of GameRun)
+    Private Shared ReadOnly runner As New Thread(AddressOf RunGames) With {.IsBackground = True}
+    Private ReadOnly ended As New ManualResetEventSlim()
+
+    Private Shared Sub RunGames()
+        For Each game As GameRun In games.GetConsumingEnumerable()
+            Try
+                Main.RunGame()
+            Catch ex As ThreadAbortException
+                Thread.ResetAbort()
+            End Try
+            game.ended.Set()
+        Next
+    End Sub
 
     Sub New()
         SetDrawingNum()
         SetValue("NoDrawHP", False)
         SetValue("replay", Nothing)
         SetValue("RetryNum", -100)
-        runner.Start()
+        If Not runner.IsAlive Then runner.Start()
+        games.Add(Me)
     End Sub
 
     ''' <summary>Clicks Start on the title menu and holds Space through the slides until stage 1 plays.</summary>
@@ -171,7 +188,7 @@ Friend Class GameRun
 
     Sub Dispose() Implements IDisposable.Dispose
         runner.Abort()
-        runner.Join()
+        ended.Wait(10000)
         StandIn(Of HashSet(Of Integer))("held").Clear()
         Mouse(0, 0, False)
     End Sub

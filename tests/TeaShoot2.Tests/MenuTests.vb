@@ -15,8 +15,7 @@ Public Class MenuTests
         Dim start As Integer = Slots(118)(0)
         Assert.True(Until(Function() DrawingY(start) < 298))
         Assert.True(Until(Function() DrawingY(start) > 302))
-        Mouse(290, 310, True)
-        Assert.True(menu.Join(5000))
+        Assert.True(Click(290, 310, Function() Not menu.IsAlive))
         Assert.False(GetValue(Of Boolean)("NoDrawHP"))
     End Sub
 
