@@ -53,8 +53,12 @@ Public Class DX
             AddHandler window.MouseDown, Sub(s, e) mouseDown = True
             AddHandler window.MouseUp, Sub(s, e) mouseDown = False
             AddHandler window.FormClosed, Sub(s, e) closed = True
-            ' A dialog of the game's own, such as an input box, takes the keys while it is open.
-            AddHandler window.LostFocus, Sub(s, e) dialogOpen = Application.OpenForms.Count > 1
+            ' A dialog of the game's own, such as an input box, takes the keys while it is open, and
+            ' the button's release, which the window then never sees: from then on it reads as up.
+            AddHandler window.LostFocus, Sub(s, e)
+                                             dialogOpen = Application.OpenForms.Count > 1
+                                             If dialogOpen Then mouseDown = False
+                                         End Sub
             window.Show()
         End If
         Return 0

@@ -41,8 +41,13 @@ Friend Module Game
     End Sub
 
     Sub Mouse(x As Integer, y As Integer, down As Boolean)
-        GetType(DX).GetField("mouse", Members).SetValue(Nothing, New Point(x, y))
+        Pointer(x, y)
         GetType(DX).GetField("mouseDown", Members).SetValue(Nothing, down)
+    End Sub
+
+    ''' <summary>Moves the pointer that the window saw last, and leaves the button as it is.</summary>
+    Sub Pointer(x As Integer, y As Integer)
+        GetType(DX).GetField("mouse", Members).SetValue(Nothing, New Point(x, y))
     End Sub
 
     ''' <summary>

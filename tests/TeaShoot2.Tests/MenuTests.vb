@@ -1,4 +1,5 @@
 Imports System.Threading
+Imports System.Windows.Forms
 Imports Xunit
 
 ''' <summary>The title menu and its Replay button's dialog.</summary>
@@ -20,14 +21,32 @@ Public Class MenuTests
     End Sub
 
     <Fact>
-    Public Sub CancelInTheReplayDialogKeepsTheMenu()
-        NewField()
-        SetValue("replayBoolean", False)
-        FPS.LibertyBoolean1 = False
-        Dim dialog As Thread = Answer("Cancel")
-        Run("SelectReplay")
-        Assert.True(dialog.Join(5000))
-        Assert.False(FPS.LibertyBoolean1)
-        Assert.False(GetValue(Of Boolean)("replayBoolean"))
+    Public Sub CancelInTheReplayDialogKeepsTheMenuThoughTheClickWasLetGoInTheDialog()
+        Using game As New GameRun()
+            Assert.True(Until(Function() GetValue(Of Boolean)("NoDrawHP")))
+            Dim dialog As Thread = Answer("Cancel")
+            ' The click on REPLAY is still held when the dialog opens and is let go in it, so the
+            ' window never sees the release. The pointer stays on REPLAY, whatever the window saw
+            ' of the real one meanwhile.
+            Mouse(300, 355, True)
+            Assert.True(Until(Function()
+                                  Pointer(300, 355)
+                                  Return Not dialog.IsAlive
+                              End Function, 5))
+            ' The answered dialog may still be closing; one that the game opened again is new.
+            Dim answered As Form() = Application.OpenForms.Cast(Of Form).ToArray()
+            Dim reopened As Boolean = Until(Function()
+                                                Pointer(300, 355)
+                                                Return Application.OpenForms.Cast(Of Form).Except(answered).Any()
+                                            End Function, 2)
+            If reopened Then
+                Mouse(0, 0, False)
+                Answer("Cancel").Join(5000)
+            End If
+            Assert.False(reopened, "the dialog opened again")
+            Assert.True(GetValue(Of Boolean)("NoDrawHP"))
+            Assert.False(GetValue(Of Boolean)("replayBoolean"))
+            Assert.True(Click(285, 305, Function() Not GetValue(Of Boolean)("NoDrawHP")), "the next click")
+        End Using
     End Sub
 End Class
