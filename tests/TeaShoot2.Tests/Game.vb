@@ -164,6 +164,10 @@ Friend Class GameRun
 
     Private Shared Sub RunGames()
         For Each game As GameRun In games.GetConsumingEnumerable()
+            ' Handles what the window was sent while no game ran, such as the pointer and the
+            ' focus that other tests' processes took, then gives it the focus, as a player's click does.
+            Application.DoEvents()
+            StandIn(Of Form)("window")?.Focus()
             Try
                 Main.RunGame()
             Catch ex As ThreadAbortException
