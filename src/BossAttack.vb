@@ -99,9 +99,9 @@ Module BossAttack
                         If DrawingFine(i).LibertyNum3 >= 10 Then
                             DrawingFine(i).LibertyNum3 = 0
                             For cnt = 1 To DrawingNum
-                                ' Each type-55 drawing is switched off and replaced by 10 type-56
-                                ' shots with random whole speeds 0 to 9 on each axis.
-                                If Config(0, DrawingConfig(cnt)) = 55 Then
+                                ' Each live type-55 drawing is switched off and replaced by 10
+                                ' type-56 shots with random whole speeds 0 to 9 on each axis.
+                                If DrawingOn(cnt) AndAlso Config(0, DrawingConfig(cnt)) = 55 Then
                                     DrawingOn(cnt) = False
                                     For o = 1 To 10 Step 1
                                         AddDrawing(56, DrawingX(cnt), DrawingY(cnt), Int(Rnd() * 10), Int(Rnd() * 10), 0, 0, 0, 0)
@@ -363,8 +363,8 @@ Module BossAttack
                                     Dim movey4 As Integer = 240 * Math.Sin(radi1)
                                     ' 0 to 360 in steps of 20 is inclusive, so 19 shots per burst.
                                     For angle1 = 0 To 360 Step 20
-                                        Dim movex5 As Integer = 30 * Math.Cos(angle1)
-                                        Dim movey5 As Integer = 30 * Math.Sin(angle1)
+                                        Dim movex5 As Integer = 30 * Math.Cos(ToRadian(angle1))
+                                        Dim movey5 As Integer = 30 * Math.Sin(ToRadian(angle1))
                                         AddDrawing(95, 320 + movex4 + movex5, 240 + movey4 + movey5, 0, 0, 0, movex5 / 15, movey5 / 15, 0)
                                     Next
                                     fine.Angle2 += 50
@@ -572,10 +572,6 @@ Module BossAttack
                                     If fine.Angle2 < 0 Then
                                         fine.Stage4BossFlag = False
                                     End If
-                                End If
-                                fine.ShotTrunNum += 1
-                                If fine.ShotTrunNum >= fine.ShotTurnMaxNum Then
-                                    Boss7Moving(i)
                                 End If
                             Case 4
                                 fine.ShotWait = 0

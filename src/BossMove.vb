@@ -162,6 +162,7 @@ Module BossMove
                         yyy = Radlus * Math.Sin(Rad)
                         AddDrawing(28, (kaze + xxx) + 320, (kaze2 + yyy) + 240, 0, 0, 0, xxx / 15, yyy / 15, 0)
                     End While
+                    DrawingFine(i).ShotTrunNum += 1
                 End If
             Case 5
                 DrawingFine(i).ShotWait += 1

@@ -189,6 +189,62 @@ Public Class FieldTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub BossPhasesCountOneTurnAVolleyAndEndAtTheirLength()
+        NewField()
+        Dim boss As Integer = AddDrawing(101, 0, 12)
+        With DrawingFine(boss)
+            .MoveProperty = 4
+            .ShotTurnMaxNum = 20
+            For volley As Integer = 1 To 20
+                For calls As Integer = 1 To 61
+                    BossMove.Boss2Shot(boss, 320, 240)
+                Next
+                Assert.Equal(If(volley < 20, volley, 0), .ShotTrunNum)
+            Next
+        End With
+        NewField()
+        boss = AddDrawing(105, 0, 12)
+        DrawingHP(boss) = 900
+        With DrawingFine(boss)
+            .MoveProperty = 3
+            .ShotWait = 4
+            .ShotTurnMaxNum = 180
+            For turn As Integer = 1 To 180
+                BossAttack.Boss7Attack(boss, DrawingFine(boss), 0, 0, 0, 0, Px, Py)
+                Assert.Equal(turn Mod 180, .ShotTrunNum)
+            Next
+            Assert.Equal(2, .MoveProperty)
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub BossBurstsFormAnEvenRingAndSpareSpentShots()
+        NewField()
+        Dim boss As Integer = AddDrawing(105, 0, 12)
+        DrawingHP(boss) = 1300
+        DrawingFine(boss).MoveProperty = 5
+        DrawingFine(boss).ShotWait = 50
+        DrawingFine(boss).ShotTurnMaxNum = Integer.MaxValue
+        BossAttack.Boss7Attack(boss, DrawingFine(boss), 0, 0, 0, 0, Px, Py)
+        Dim directions As List(Of Double) = Slots(95).Select(Function(s) Math.Atan2(DrawingFine(s).Movey, DrawingFine(s).Movex) * 180 / Math.PI).ToList()
+        Assert.Equal(19, directions.Count)
+        For angle As Integer = 0 To 340 Step 20
+            Dim expected As Integer = angle
+            Assert.Contains(directions, Function(d) Math.Abs((d - expected + 540) Mod 360 - 180) < 3)
+        Next
+        NewField()
+        boss = AddDrawing(91, 0, 12)
+        Dim spent As Integer = AddDrawing(55, 100, 100, 1, 0)
+        AddDrawing(55, 200, 200, 1, 0)
+        DrawingOn(spent) = False
+        DrawingFine(boss).MoveProperty = 7
+        DrawingFine(boss).LibertyNum3 = 9
+        DrawingFine(boss).ShotWait = 40
+        BossAttack.Boss4Attack(boss, DrawingFine(boss), 0, 0, 0, 0, Px, Py)
+        Assert.Equal(10, Slots(56).Count)
+    End Sub
+
     ''' <summary>Each boss row as its map places it, with the rows its attacks add.</summary>
     Public Shared ReadOnly Bosses As New TheoryData(Of Integer, Integer()) From {
         {100, {18, 14, 11}}, {101, {28, 29}}, {102, {44, 36, 37, 32}}, {91, {54, 55, 56}}, {104, {66, 67}}, {105, {92, 93, 94, 95, 96, 97}}}
