@@ -667,11 +667,12 @@ Configstart:
     ''' <summary>
     ''' Every track passes through the one file Data\Sound\buf.mp3. It is written, loaded into a
     ''' sound handle and deleted again, so LoadSoundMem has to run between decode and delete.
-    ''' soundmem keeps only the newest handle, so the playing track is stopped before the handle is
-    ''' replaced.
+    ''' soundmem keeps only the newest handle, so the playing track is stopped and deleted before
+    ''' the handle is replaced.
     ''' </summary>
     Private Sub LoadMusic(loadst As String)
         StopSoundMem(soundmem)
+        DeleteSoundMem(soundmem)
         DatToMusic(AppPath() + "\Data\Sound\" + loadst + ".dat")
         soundmem = LoadSoundMem(AppPath() + "\Data\Sound\buf.mp3")
         PlaySoundMem(soundmem, DX_PLAYTYPE_LOOP)

@@ -276,4 +276,12 @@ Public Class DX
     Public Shared Function StopSoundMem(soundHandle As Integer) As Integer
         Return If(playing.Remove(soundHandle), 0, -1)
     End Function
+
+    ''' <summary>Frees the sound; its handle is not handed out again.</summary>
+    Public Shared Function DeleteSoundMem(soundHandle As Integer) As Integer
+        If soundHandle < 0 OrElse soundHandle >= sounds.Count Then Return -1
+        playing.Remove(soundHandle)
+        sounds(soundHandle) = Nothing
+        Return 0
+    End Function
 End Class

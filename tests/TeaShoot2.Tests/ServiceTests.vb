@@ -16,6 +16,7 @@ Public Class ServiceTests
             Dim playing As Dictionary(Of Integer, Integer) = StandIn(Of Dictionary(Of Integer, Integer))("playing")
             Assert.Equal(DX.DX_PLAYTYPE_LOOP, playing(track))
             Assert.False(playing.ContainsKey(before))
+            Assert.Null(StandIn(Of List(Of Byte()))("sounds")(before))
             Assert.Equal({CByte(255), CByte(55)}, StandIn(Of List(Of Byte()))("sounds")(track))
             Assert.False(File.Exists(DataPath("Sound", "buf.mp3")))
         Finally
