@@ -395,9 +395,10 @@ Module BossAttack
                                 fine.ShotWait = 0
                                 fine.Angle += 15
                                 If fine.Angle > 480 Then fine.Angle -= 480
-                                ' -1 means no drawing was added, so only real indices are listed.
+                                ' -1 means no drawing was added, so only real indices are listed,
+                                ' each once.
                                 Dim add As Integer = AddDrawing(95, 640, fine.Angle, 0, 0, 0, (px - x) / 20, (py - y) / 20, 50)
-                                If add <> -1 Then boss7list1.Add(add)
+                                If add <> -1 AndAlso boss7list1.IndexOf(add) = -1 Then boss7list1.Add(add)
                                 For i1 = 0 To boss7list1.Count - 1
                                     If Config(0, DrawingConfig(boss7list1(i1))) = 95 Then
                                         ' Listed 95 shots lose 5% speed per fire, roughly half

@@ -32,8 +32,8 @@ Module BossMove
 
                     Case 1
                         DrawingFine(i).MoveProperty = 2
-                        DrawingFine(i).MoveFinishX = 480 - height
-                        DrawingFine(i).MoveFinishY = 0
+                        DrawingFine(i).MoveFinishX = 0
+                        DrawingFine(i).MoveFinishY = 480 - height
 
                     Case 2
                         DrawingFine(i).MoveProperty = 3
