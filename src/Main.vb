@@ -2032,13 +2032,13 @@ Configstart:
 
                 Dim copy As Integer = MakeGraph(640, 480)
                 GetDrawScreenGraph(0, 0, 640, 480, copy)
-                For i = 1 To 20
+                For ii As Integer = 1 To 20
                     ClearDrawScreen()
                     GraphFilter(copy, DX_GRAPH_FILTER_HSB, 0, 0, 0, 25)
                     DrawGraph(0, 0, copy, 0)
                     WaitTimer(70)
                 Next
-                For i = 1 To 20
+                For ii As Integer = 1 To 20
                     ClearDrawScreen()
                     GraphFilter(copy, DX_GRAPH_FILTER_HSB, 0, 0, 0, -25)
                     DrawGraph(0, 0, copy, 0)
@@ -2078,7 +2078,7 @@ Configstart:
             Case 7
                 Dim copy As Integer = MakeGraph(640, 480)
                 GetDrawScreenGraph(0, 0, 640, 480, copy)
-                For i = 1 To 40
+                For ii As Integer = 1 To 40
                     ClearDrawScreen()
                     GraphFilter(copy, DX_GRAPH_FILTER_HSB, 0, 0, 0, 25)
                     DrawGraph(0, 0, copy, 0)
