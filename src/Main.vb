@@ -323,6 +323,7 @@ Restart:
             WaitTimer(ConfigStart)
         Next
 
+        DeleteGraph(copy)
         copy = MakeGraph(640, 480)
         GetDrawScreenGraph(0, 0, 640, 480, copy)
         For i As Integer = 1 To 40
@@ -344,6 +345,7 @@ Restart:
             End Select
             WaitTimer(ConfigStart)
         Next
+        DeleteGraph(copy)
         copy = MakeGraph(640, 480)
         GetDrawScreenGraph(0, 0, 640, 480, copy)
         For i As Integer = 1 To 40
@@ -365,6 +367,7 @@ Restart:
             End Select
             WaitTimer(ConfigStart)
         Next
+        DeleteGraph(copy)
         copy = MakeGraph(640, 480)
         GetDrawScreenGraph(0, 0, 640, 480, copy)
         For i As Integer = 1 To 40
@@ -386,6 +389,7 @@ Restart:
             End Select
             WaitTimer(ConfigStart)
         Next
+        DeleteGraph(copy)
         copy = MakeGraph(640, 480)
         GetDrawScreenGraph(0, 0, 640, 480, copy)
         For i As Integer = 1 To 40
@@ -404,6 +408,7 @@ Restart:
 ' Game setup. The player's text and size come from config row 0; height and width bound its
 ' movement.
 Configstart:
+        DeleteGraph(copy)
         MapNumber = 1
         LoadMap("Map" & MapNumber & ".dat")
         Pst = Config(1, 0)
@@ -2044,6 +2049,7 @@ Configstart:
                     DrawGraph(0, 0, copy, 0)
                     WaitTimer(30)
                 Next
+                DeleteGraph(copy)
                 FPS.BossAddress = 0
                 FPS.NoLoad = False
             ' Event 4 also clears BossAddress at the exit; 5 and 6 leave that to event 2.
@@ -2085,6 +2091,7 @@ Configstart:
                     DrawString(Px, Py, "_-=三(^o^)_旦", GetColor(255, 0, 0))
                     WaitTimer(70)
                 Next
+                DeleteGraph(copy)
                 SetBackgroundColor(255, 255, 255)
                 DrawingOn(i) = False
                 For i2 As Double = 0 To 1 Step 0.05

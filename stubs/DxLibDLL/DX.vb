@@ -200,8 +200,16 @@ Public Class DX
         Return graphs.Count - 1
     End Function
 
-    Public Shared Function DrawGraph(x As Integer, y As Integer, grHandle As Integer, transFlag As Integer) As Integer
+    ''' <summary>Frees the image; its handle is not handed out again.</summary>
+    Public Shared Function DeleteGraph(grHandle As Integer) As Integer
         If grHandle < 0 OrElse grHandle >= graphs.Count Then Return -1
+        graphs(grHandle)?.Dispose()
+        graphs(grHandle) = Nothing
+        Return 0
+    End Function
+
+    Public Shared Function DrawGraph(x As Integer, y As Integer, grHandle As Integer, transFlag As Integer) As Integer
+        If grHandle < 0 OrElse grHandle >= graphs.Count OrElse graphs(grHandle) Is Nothing Then Return -1
         Dim graph As Bitmap = graphs(grHandle)
         Using attributes As New Imaging.ImageAttributes()
             If transFlag <> 0 Then attributes.SetColorKey(transColor, transColor)
