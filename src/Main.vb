@@ -149,6 +149,8 @@ Restart:
             replay.Finish()
         End If
         replayBoolean = False
+        GoalEvent = False
+        GoalEvent_Append = False
         FPS = New Fine
         SetBackgroundColor(0, 0, 0)
         FontColor = GetColor(255, 255, 255)
