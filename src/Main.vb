@@ -2141,7 +2141,7 @@ Configstart:
     ''' Replaces VB's Rnd in this module with the seeded Rng, so all randomness follows RandomSeed.
     ''' Returns a value in [0, 1).
     ''' </summary>
-    Public Function Rnd() As Single
+    Public Function Rnd() As Double
         Return Rng.NextDouble
     End Function
     ''' <summary>
