@@ -101,7 +101,7 @@ Module BossAttack
                             For cnt = 1 To DrawingNum
                                 ' Each live type-55 drawing is switched off and replaced by 10
                                 ' type-56 shots with random whole speeds 0 to 9 on each axis.
-                                If DrawingOn(cnt) AndAlso Config(0, DrawingConfig(cnt)) = 55 Then
+                                If DrawingOn(cnt) AndAlso Config(ConfigNumber, DrawingConfig(cnt)) = 55 Then
                                     DrawingOn(cnt) = False
                                     For o = 1 To 10 Step 1
                                         AddDrawing(56, DrawingX(cnt), DrawingY(cnt), Int(Rnd() * 10), Int(Rnd() * 10), 0, 0, 0, 0)
@@ -400,7 +400,7 @@ Module BossAttack
                                 Dim add As Integer = AddDrawing(95, 640, fine.Angle, 0, 0, 0, (px - x) / 20, (py - y) / 20, 50)
                                 If add <> -1 AndAlso boss7list1.IndexOf(add) = -1 Then boss7list1.Add(add)
                                 For i1 = 0 To boss7list1.Count - 1
-                                    If Config(0, DrawingConfig(boss7list1(i1))) = 95 Then
+                                    If Config(ConfigNumber, DrawingConfig(boss7list1(i1))) = 95 Then
                                         ' Listed 95 shots lose 5% speed per fire, roughly half
                                         ' after 14 fires (1.05^14 ≈ 1.98).
                                         DrawingFine(boss7list1(i1)).Movex /= 1.05
@@ -417,7 +417,7 @@ Module BossAttack
                                 ' then all sent off at (3, 0).
                                 If fine.ShotTrunNum + 1 >= fine.ShotTurnMaxNum Then
                                     For i1 = 0 To boss7list1.Count - 1
-                                        If Config(0, DrawingConfig(boss7list1(i1))) = 95 Then
+                                        If Config(ConfigNumber, DrawingConfig(boss7list1(i1))) = 95 Then
                                             With DrawingFine(boss7list1(i1))
                                                 .Movex = 3
                                                 .Movey = 0
@@ -459,7 +459,7 @@ Module BossAttack
                                 End If
                                 For i1 = 0 To boss7list1.Count - 1
                                     Dim num As Integer = boss7list1(i1)
-                                    Dim configNum As Integer = Config(0, DrawingConfig(num))
+                                    Dim configNum As Integer = Config(ConfigNumber, DrawingConfig(num))
                                     If DrawingOn(num) Then
                                         If configNum = 95 Then
                                             DrawingFine(num).Movex *= 1.1
@@ -473,7 +473,7 @@ Module BossAttack
                                 fine.Angle += 15
                                 If fine.ShotTrunNum + 1 >= fine.ShotTurnMaxNum Then
                                     For i1 = 0 To boss7list1.Count - 1
-                                        If Config(0, DrawingConfig(boss7list1(i1))) = 95 Or Config(0, DrawingConfig(boss7list1(i1))) = 96 Then
+                                        If Config(ConfigNumber, DrawingConfig(boss7list1(i1))) = 95 Or Config(ConfigNumber, DrawingConfig(boss7list1(i1))) = 96 Then
                                             With DrawingFine(boss7list1(i1))
                                                 .Movex = 3
                                                 .Movey = 0
@@ -517,7 +517,7 @@ Module BossAttack
                                 Next
                                 If fine.ShotTrunNum + 1 >= fine.ShotTurnMaxNum Then
                                     For i1 = 0 To boss7list1.Count - 1
-                                        If Config(0, DrawingConfig(boss7list1(i1))) = 95 Or Config(0, DrawingConfig(boss7list1(i1))) = 96 Then
+                                        If Config(ConfigNumber, DrawingConfig(boss7list1(i1))) = 95 Or Config(ConfigNumber, DrawingConfig(boss7list1(i1))) = 96 Then
                                             With DrawingFine(boss7list1(i1))
                                                 .Movex = 3
                                                 .Movey = 0
@@ -826,7 +826,7 @@ Module BossAttack
                                     ' this phase.
                                     For i1 = 0 To DrawingNum
                                         If DrawingOn(i1) Then
-                                            If Config(0, DrawingConfig(i1)) = 92 Then
+                                            If Config(ConfigNumber, DrawingConfig(i1)) = 92 Then
                                                 DrawingFine(i1).Movex *= 1.01
                                                 DrawingFine(i1).Movey *= 1.01
                                             End If
@@ -850,7 +850,7 @@ Module BossAttack
                                     AddDrawing(93, 640, Int(Rnd() * 480), 0, 0, 0, (px - x) / 150, (py - y) / 150, 0)
                                     For i1 = 0 To DrawingNum
                                         If DrawingOn(i1) Then
-                                            Select Case Config(0, DrawingConfig(i1))
+                                            Select Case Config(ConfigNumber, DrawingConfig(i1))
                                                 Case 92
                                                     DrawingFine(i1).Movex /= 1.01
                                                     DrawingFine(i1).Movey /= 1.01

@@ -237,7 +237,7 @@ Module BossMove
                 ' marked so that its type movement is not used.
                 For j = 1 To DrawingNum
                     If DrawingOn(j) Then
-                        If Config(0, DrawingConfig(j)) = 32 Then
+                        If Config(ConfigNumber, DrawingConfig(j)) = 32 Then
                             DrawingFine(j).Movex = 0
                             DrawingFine(j).Movey = 0
                             DrawingFine(j).NotTypeUseMove = True
@@ -259,7 +259,7 @@ Module BossMove
                         DrawingFine(i).ShotTurnMaxNum = 10
                         For j = 1 To DrawingNum
                             If DrawingOn(j) Then
-                                If Config(0, DrawingConfig(j)) = 32 Then
+                                If Config(ConfigNumber, DrawingConfig(j)) = 32 Then
                                     ' In this phase those drawings get a horizontal Movex of 2
                                     ' instead.
                                     DrawingFine(j).Movex = 2

@@ -413,9 +413,9 @@ Configstart:
         DeleteGraph(copy)
         MapNumber = 1
         LoadMap("Map" & MapNumber & ".dat")
-        Pst = Config(1, 0)
-        Pheight = CInt(Config(2, 0))
-        Pwidth = CInt(Config(3, 0))
+        Pst = Config(ConfigText, 0)
+        Pheight = CInt(Config(ConfigHeight, 0))
+        Pwidth = CInt(Config(ConfigWidth, 0))
         Php = 255
         Pfight = 255
         ' The 100 config-8 drawings only add load while WaitNum is tuned and are switched off once
@@ -528,7 +528,7 @@ Configstart:
                                 WaitTimer(FPS.WaitNum)
                             End If
                             For x = 0 To DrawingNum
-                                If Config(0, DrawingConfig(x)) <> -1 Then
+                                If Config(ConfigNumber, DrawingConfig(x)) <> -1 Then
                                     DrawingX(x) -= iii / 2
                                 End If
 
@@ -780,11 +780,11 @@ Configstart:
                 DrawingFine(selected) = New Fine
                 DrawingOn(selected) = True
                 DrawingConfig(selected) = configNum
-                DrawingHP(selected) = CInt(Config(9, configNum))
+                DrawingHP(selected) = CInt(Config(ConfigHP, configNum))
                 ' Move type 2 aims at the player at spawn time and covers the distance in 100
                 ' ticks: spawned at x 0 with Px 300, Movex is 3. The start types below may
                 ' overwrite this.
-                If Config(4, configNum) = 2 Then
+                If Config(ConfigMove, configNum) = 2 Then
                     DrawingFine(selected).Movex = (Px - x) / 100
                     DrawingFine(selected).Movey = (Py - y) / 100
                 End If
@@ -821,7 +821,7 @@ Configstart:
                     Case 1
                         ' Random x in 0..639, starting its own height above the top edge.
                         DrawingX(selected) = Int(Rnd() * 640)
-                        DrawingY(selected) = -CDbl(Config(2, configNum))
+                        DrawingY(selected) = -CDbl(Config(ConfigHeight, configNum))
                     Case 2
                         DrawingX(selected) = x
                         DrawingY(selected) = y
@@ -833,24 +833,24 @@ Configstart:
                     ' bar, dies through event 1 and halts map scrolling until then.
                     Case 3
                         DrawingX(selected) = -100
-                        DrawingY(selected) = 240 - (CDbl(Config(2, configNum)) / 2)
+                        DrawingY(selected) = 240 - (CDbl(Config(ConfigHeight, configNum)) / 2)
                         DrawingFine(selected).MoveProperty = 5
                         DrawingFine(selected).MoveFinishX = 20
-                        DrawingFine(selected).MoveFinishY = 240 - (Config(2, configNum) / 2)
+                        DrawingFine(selected).MoveFinishY = 240 - (Config(ConfigHeight, configNum) / 2)
                         DrawingX(selected) = -200
-                        DrawingY(selected) = 240 - (Config(2, configNum) / 2)
+                        DrawingY(selected) = 240 - (Config(ConfigHeight, configNum) / 2)
                         DrawingFine(selected).FrameX = (DrawingFine(selected).MoveFinishX - DrawingX(selected)) / 50
                         DrawingFine(selected).FrameY = (DrawingFine(selected).MoveFinishY - DrawingY(selected)) / 50
                         DrawingFine(selected).ShowHP = True
-                        DrawingFine(selected).ShowHPMAX = CInt(Config(9, configNum))
+                        DrawingFine(selected).ShowHPMAX = CInt(Config(ConfigHP, configNum))
                         DrawingFine(selected).DieEvents = 1
                         FPS.NoLoad = True
                     ' Columns 5 and 6 must hold "~"-separated values here; the part after the
                     ' first "~" is used, and a value without "~" throws. For this reason the
                     ' VelvetyScreen scaling at load skips start types 4 and 7.
                     Case 4
-                        Dim xx() As String = Config(5, configNum).Split("~")
-                        Dim yy() As String = Config(6, configNum).Split("~")
+                        Dim xx() As String = Config(ConfigTypeX, configNum).Split("~")
+                        Dim yy() As String = Config(ConfigTypeY, configNum).Split("~")
 
                         DrawingX(selected) = 680
                         DrawingY(selected) = yy(1)
@@ -863,7 +863,7 @@ Configstart:
                         ' die event, on its next update.
                         DrawingOn(selected) = False
                         For i2 As Integer = 1 To DrawingNum
-                            Select Case Config(0, DrawingConfig(i2))
+                            Select Case Config(ConfigNumber, DrawingConfig(i2))
                                 Case = -1
 
                                 Case 26, 22
@@ -881,8 +881,8 @@ Configstart:
                         DrawingFine(selected).Movey = MoveY
                         DrawingFine(selected).Waiting = Waiting
                     Case 7
-                        Dim xx() As String = Config(5, configNum).Split("~")
-                        Dim yy() As String = Config(6, configNum).Split("~")
+                        Dim xx() As String = Config(ConfigTypeX, configNum).Split("~")
+                        Dim yy() As String = Config(ConfigTypeY, configNum).Split("~")
 
                         DrawingX(selected) = 680
                         DrawingY(selected) = y * 20 - 20
@@ -893,31 +893,31 @@ Configstart:
                     Case 8
                         DrawingFine(selected).MoveProperty = 1
                         DrawingX(selected) = 700
-                        DrawingY(selected) = 240 - (CDbl(Config(2, configNum)) / 2)
+                        DrawingY(selected) = 240 - (CDbl(Config(ConfigHeight, configNum)) / 2)
                         DrawingFine(selected).FrameX = (DrawingFine(selected).MoveFinishX - DrawingX(selected)) / 50
                         DrawingFine(selected).FrameY = (DrawingFine(selected).MoveFinishY - DrawingY(selected)) / 50
                         DrawingFine(selected).ShowHP = True
-                        DrawingFine(selected).ShowHPMAX = CInt(Config(9, configNum))
+                        DrawingFine(selected).ShowHPMAX = CInt(Config(ConfigHP, configNum))
                         DrawingFine(selected).DieEvents = 4
                         LoadMusic("boss2")
                         FPS.NoLoad = True
                     Case 9
                         DrawingX(selected) = Int(Rnd() * 640)
-                        DrawingY(selected) = 480 + CDbl(Config(2, configNum))
+                        DrawingY(selected) = 480 + CDbl(Config(ConfigHeight, configNum))
                     ' Columns cycle x = 0, 128, ..., 640. After the counter reaches 5 it is set to
                     ' -1, so the next spawn lands at 0. Type 10 enters from the top and type 11
                     ' from the bottom, each with its own counter.
                     Case 10
                         FPS.Xtype2 += 1
                         DrawingX(selected) = FPS.Xtype2 * 128
-                        DrawingY(selected) = -CDbl(Config(2, configNum))
+                        DrawingY(selected) = -CDbl(Config(ConfigHeight, configNum))
                         If FPS.Xtype2 >= 5 Then
                             FPS.Xtype2 = -1
                         End If
                     Case 11
                         FPS.Xtype += 1
                         DrawingX(selected) = FPS.Xtype * 128
-                        DrawingY(selected) = 480 + CDbl(Config(2, configNum))
+                        DrawingY(selected) = 480 + CDbl(Config(ConfigHeight, configNum))
                         If FPS.Xtype >= 5 Then
                             FPS.Xtype = -1
                         End If
@@ -928,13 +928,13 @@ Configstart:
                     Case 12
                         DrawingFine(selected).MoveProperty = 1
                         DrawingX(selected) = 700
-                        DrawingY(selected) = 240 - (CDbl(Config(2, configNum)) / 2)
-                        DrawingFine(selected).MoveFinishX = CInt(620 - CDbl(Config(3, configNum)))
-                        DrawingFine(selected).MoveFinishY = CInt(240 - (CDbl(Config(2, configNum)) / 2))
+                        DrawingY(selected) = 240 - (CDbl(Config(ConfigHeight, configNum)) / 2)
+                        DrawingFine(selected).MoveFinishX = CInt(620 - CDbl(Config(ConfigWidth, configNum)))
+                        DrawingFine(selected).MoveFinishY = CInt(240 - (CDbl(Config(ConfigHeight, configNum)) / 2))
                         DrawingFine(selected).FrameX = (DrawingFine(selected).MoveFinishX - DrawingX(selected)) / 50
                         DrawingFine(selected).FrameY = (DrawingFine(selected).MoveFinishY - DrawingY(selected)) / 50
                         DrawingFine(selected).ShowHP = True
-                        DrawingFine(selected).ShowHPMAX = CInt(Config(9, configNum))
+                        DrawingFine(selected).ShowHPMAX = CInt(Config(ConfigHP, configNum))
                         DrawingFine(selected).DieEvents = 5
                         FPS.NoLoad = True
                         FPS.BossAddress = selected
@@ -980,13 +980,13 @@ Configstart:
                     Case 20
                         DrawingFine(selected).MoveProperty = 1
                         DrawingX(selected) = 700
-                        DrawingY(selected) = 240 - (CDbl(Config(2, configNum)) / 2)
-                        DrawingFine(selected).MoveFinishX = CInt(620 - CDbl(Config(3, configNum)))
-                        DrawingFine(selected).MoveFinishY = CInt(240 - (CDbl(Config(2, configNum)) / 2))
+                        DrawingY(selected) = 240 - (CDbl(Config(ConfigHeight, configNum)) / 2)
+                        DrawingFine(selected).MoveFinishX = CInt(620 - CDbl(Config(ConfigWidth, configNum)))
+                        DrawingFine(selected).MoveFinishY = CInt(240 - (CDbl(Config(ConfigHeight, configNum)) / 2))
                         DrawingFine(selected).FrameX = (DrawingFine(selected).MoveFinishX - DrawingX(selected)) / 50
                         DrawingFine(selected).FrameY = (DrawingFine(selected).MoveFinishY - DrawingY(selected)) / 50
                         DrawingFine(selected).ShowHP = True
-                        DrawingFine(selected).ShowHPMAX = CInt(Config(9, configNum))
+                        DrawingFine(selected).ShowHPMAX = CInt(Config(ConfigHP, configNum))
                         DrawingFine(selected).DieEvents = 5
                         FPS.BossAddress = selected
                         FPS.NoLoad = True
@@ -1018,13 +1018,13 @@ Configstart:
                     Case 24
                         DrawingFine(selected).MoveProperty = 1
                         DrawingX(selected) = 700
-                        DrawingY(selected) = 240 - (CDbl(Config(2, configNum)) / 2)
-                        DrawingFine(selected).MoveFinishX = CInt(620 - CDbl(Config(3, configNum)))
-                        DrawingFine(selected).MoveFinishY = CInt(240 - (CDbl(Config(2, configNum)) / 2))
+                        DrawingY(selected) = 240 - (CDbl(Config(ConfigHeight, configNum)) / 2)
+                        DrawingFine(selected).MoveFinishX = CInt(620 - CDbl(Config(ConfigWidth, configNum)))
+                        DrawingFine(selected).MoveFinishY = CInt(240 - (CDbl(Config(ConfigHeight, configNum)) / 2))
                         DrawingFine(selected).FrameX = (DrawingFine(selected).MoveFinishX - DrawingX(selected)) / 50
                         DrawingFine(selected).FrameY = (DrawingFine(selected).MoveFinishY - DrawingY(selected)) / 50
                         DrawingFine(selected).ShowHP = True
-                        DrawingFine(selected).ShowHPMAX = CInt(Config(9, configNum))
+                        DrawingFine(selected).ShowHPMAX = CInt(Config(ConfigHP, configNum))
                         DrawingFine(selected).DieEvents = 6
                         FPS.BossAddress = selected
                         FPS.NoLoad = True
@@ -1049,13 +1049,13 @@ Configstart:
                     Case 26
                         DrawingFine(selected).MoveProperty = 1
                         DrawingX(selected) = 700
-                        DrawingY(selected) = 240 - (CDbl(Config(2, configNum)) / 2)
-                        DrawingFine(selected).MoveFinishX = CInt(620 - CDbl(Config(3, configNum)))
-                        DrawingFine(selected).MoveFinishY = CInt(240 - (CDbl(Config(2, configNum)) / 2))
+                        DrawingY(selected) = 240 - (CDbl(Config(ConfigHeight, configNum)) / 2)
+                        DrawingFine(selected).MoveFinishX = CInt(620 - CDbl(Config(ConfigWidth, configNum)))
+                        DrawingFine(selected).MoveFinishY = CInt(240 - (CDbl(Config(ConfigHeight, configNum)) / 2))
                         DrawingFine(selected).FrameX = (DrawingFine(selected).MoveFinishX - DrawingX(selected)) / 50
                         DrawingFine(selected).FrameY = (DrawingFine(selected).MoveFinishY - DrawingY(selected)) / 50
                         DrawingFine(selected).ShowHP = True
-                        DrawingFine(selected).ShowHPMAX = CInt(Config(9, configNum))
+                        DrawingFine(selected).ShowHPMAX = CInt(Config(ConfigHP, configNum))
                         DrawingFine(selected).DieEvents = 7
                         FPS.BossAddress = selected
                         FPS.NoLoad = True
@@ -1203,18 +1203,18 @@ Configstart:
                 x = CInt(DrawingX(i))
                 y = CInt(DrawingY(i))
                 drawConfig = DrawingConfig(i)
-                num = CInt(Config(0, drawConfig))
-                st = Config(1, drawConfig)
-                height = CInt(Config(2, drawConfig))
-                width = CInt(Config(3, drawConfig))
-                move = CInt(Config(4, drawConfig))
-                moveTypeX = Config(5, drawConfig)
-                moveTypeY = Config(6, drawConfig)
-                damege = CInt(Config(7, drawConfig))
-                shell = CInt(Config(8, drawConfig))
-                hp = CInt(Config(9, drawConfig))
+                num = CInt(Config(ConfigNumber, drawConfig))
+                st = Config(ConfigText, drawConfig)
+                height = CInt(Config(ConfigHeight, drawConfig))
+                width = CInt(Config(ConfigWidth, drawConfig))
+                move = CInt(Config(ConfigMove, drawConfig))
+                moveTypeX = Config(ConfigTypeX, drawConfig)
+                moveTypeY = Config(ConfigTypeY, drawConfig)
+                damege = CInt(Config(ConfigDamege, drawConfig))
+                shell = CInt(Config(ConfigShell, drawConfig))
+                hp = CInt(Config(ConfigHP, drawConfig))
                 start = CInt(Config(ConfigStart, drawConfig))
-                hit = CInt(Config(11, drawConfig))
+                hit = CInt(Config(ConfigHit, drawConfig))
                 drawFine = DrawingFine(i)
                 ' Boss HP bar, 255 px at ShowHPMAX; HP 500 of 1000 reaches 127.5 px. Column 9 must
                 ' be nonzero for any kind that sets ShowHP.
@@ -1263,7 +1263,7 @@ Configstart:
                             ' Text starting with "IMAGE" names a bitmap drawn by DrawPicture
                             ' instead of printed text.
                             If Left(st, 5) = "IMAGE" Then
-                                DrawPicture(Config(1, drawConfig), drawFine, x, y)
+                                DrawPicture(Config(ConfigText, drawConfig), drawFine, x, y)
                             Else
                                 Select Case num
                                     ' Kinds 7, 19 and 116 take the player's colour, orange with
@@ -1871,8 +1871,8 @@ Configstart:
         Dim damagetype4 As Integer
         Dim bufx As Integer = DrawingX(num)
         Dim bufy As Integer = DrawingY(num)
-        Dim bufh As Integer = Config(2, DrawingConfig(num))
-        Dim bufw As Integer = Config(3, DrawingConfig(num))
+        Dim bufh As Integer = Config(ConfigHeight, DrawingConfig(num))
+        Dim bufw As Integer = Config(ConfigWidth, DrawingConfig(num))
         Select Case hit
             Case 1, 2
                 damagetype1 = 0
@@ -1894,13 +1894,13 @@ Configstart:
         End Select
         For i As Integer = 1 To DrawingNum
             If DrawingOn(i) Then
-                Dim ooo As Integer = (Config(11, DrawingConfig(i)))
+                Dim ooo As Integer = (Config(ConfigHit, DrawingConfig(i)))
 
                 If (ooo = damagetype1) Or (ooo = damagetype2) Or (ooo = damagetype3) Or (ooo = damagetype4) Then
                     Dim x As Integer = CInt(DrawingX(i))
                     Dim y As Integer = CInt(DrawingY(i))
-                    Dim h As Integer = Config(2, DrawingConfig(i))
-                    Dim w As Integer = Config(3, DrawingConfig(i))
+                    Dim h As Integer = Config(ConfigHeight, DrawingConfig(i))
+                    Dim w As Integer = Config(ConfigWidth, DrawingConfig(i))
                     ' Boxes overlap when either left edge lies within the other's width, edges
                     ' included, and likewise for y. A box at x 0 with width 10 touches one at x
                     ' 10.
@@ -1910,7 +1910,7 @@ Configstart:
                            ((y <= bufy) And (y + h >= bufy)) Then
                             Select Case type
                                 Case 0
-                                    DrawingHP(i) -= CDbl(Config(7, DrawingConfig(num)))
+                                    DrawingHP(i) -= CDbl(Config(ConfigDamege, DrawingConfig(num)))
                                     DrawingFine(i).AnimeNum = 2
                                     DrawingFine(i).AnimePattern = 1
 
@@ -1918,7 +1918,7 @@ Configstart:
                                     If (ooo <> 7) Then DrawingOn(num) = False
                                 Case 1
 
-                                    Php -= CDbl(Config(7, DrawingConfig(num)))
+                                    Php -= CDbl(Config(ConfigDamege, DrawingConfig(num)))
 
 
                                     DrawingOn(num) = False
@@ -2009,10 +2009,10 @@ Configstart:
         Select Case DrawingFine(i).DieEvents
             Case 1
                 ' Boss 1 leaves toward x -200, y 240 - height, using whole-pixel comparisons.
-                If (Int(DrawingY(i)) <> ((240 - (CDbl(Config(2, DrawingConfig(i))))))) Or (Int(DrawingX(i)) <> -200) Then
+                If (Int(DrawingY(i)) <> ((240 - (CDbl(Config(ConfigHeight, DrawingConfig(i))))))) Or (Int(DrawingX(i)) <> -200) Then
                     DrawingOn(i) = True
-                    If Int(DrawingY(i)) <> ((240 - (CDbl(Config(2, DrawingConfig(i)))))) Then
-                        If DrawingY(i) > ((240 - (CDbl(Config(2, DrawingConfig(i)))))) Then
+                    If Int(DrawingY(i)) <> ((240 - (CDbl(Config(ConfigHeight, DrawingConfig(i)))))) Then
+                        If DrawingY(i) > ((240 - (CDbl(Config(ConfigHeight, DrawingConfig(i)))))) Then
                             DrawingY(i) -= 1
                         Else
                             DrawingY(i) += 1
@@ -2127,12 +2127,12 @@ Configstart:
                 FPS.LoadX = Mx
                 FPS.NoLoad = False
         End Select
-        If Config(11, DrawingConfig(i)) = 6 Then
+        If Config(ConfigHit, DrawingConfig(i)) = 6 Then
             For ii As Integer = 1 To 20
                 AddDrawing(33, DrawingX(i), DrawingY(i))
             Next
         End If
-        If Config(11, DrawingConfig(i)) = 128 Then
+        If Config(ConfigHit, DrawingConfig(i)) = 128 Then
             FPS.LibertyBoolean3 = True
         End If
 
@@ -2177,7 +2177,7 @@ Configstart:
                         MapNumber = strb(1)
                     Case "enemyclear"
                         For i As Integer = 0 To DrawingNum
-                            If Config(0, DrawingConfig(i)) <> -1 Then
+                            If Config(ConfigNumber, DrawingConfig(i)) <> -1 Then
                                 DrawingOn(i) = False
                             End If
                         Next
