@@ -37,11 +37,6 @@ Module Main
     Public Const ConfigDamege = 7
     Public Const ConfigShell = 8
     Public Const ConfigHP = 9
-    ''' <summary>
-    ''' ConfigStart is both the column index 10 and, throughout this module, the plain number 10: 10
-    ''' ms waits, the ±10 FPS band, the +10 shot charge, config row 10 fired by shell type 1, and
-    ''' the 10 fragments of a homing shot. Changing it changes all of these.
-    ''' </summary>
     Public Const ConfigStart = 10
     Public Const ConfigHit = 11
 
@@ -322,7 +317,7 @@ Restart:
                 Case 1
                     GoTo Configstart
             End Select
-            WaitTimer(ConfigStart)
+            WaitTimer(10)
         Next
 
         DeleteGraph(copy)
@@ -345,7 +340,7 @@ Restart:
                 Case 1
                     GoTo Configstart
             End Select
-            WaitTimer(ConfigStart)
+            WaitTimer(10)
         Next
         DeleteGraph(copy)
         copy = MakeGraph(640, 480)
@@ -367,7 +362,7 @@ Restart:
                 Case 1
                     GoTo Configstart
             End Select
-            WaitTimer(ConfigStart)
+            WaitTimer(10)
         Next
         DeleteGraph(copy)
         copy = MakeGraph(640, 480)
@@ -389,7 +384,7 @@ Restart:
                 Case 1
                     GoTo Configstart
             End Select
-            WaitTimer(ConfigStart)
+            WaitTimer(10)
         Next
         DeleteGraph(copy)
         copy = MakeGraph(640, 480)
@@ -621,13 +616,13 @@ Configstart:
                 If (CheckHitKey(KEY_INPUT_F) And (Pfight > 0 = True)) Then
 
                     Pfight -= 1
-                    Pinterval += ConfigStart
+                    Pinterval += 10
 
                     If Pfight <= 0 Then
                         Pnotfight = 1000
                     End If
                 Else
-                    Select Case FPS.FrameCount Mod ConfigStart
+                    Select Case FPS.FrameCount Mod 10
                         Case 0
                             If Pfight < 255 Then
                                 Pfight += 1
@@ -666,7 +661,7 @@ Configstart:
                 Case 1
                     Exit Do
             End Select
-            WaitTimer(ConfigStart)
+            WaitTimer(10)
         Loop
         WaitScreen()
         GoTo Restart
@@ -1118,7 +1113,7 @@ Configstart:
             FPS.FPSnum = FPS.NowFPS
             FPS.FrameCount = 0
             FPS.FrameStart = Timer
-            If FPS.FPSnum <= MaxFPS + ConfigStart And FPS.FPSnum >= MaxFPS - ConfigStart Then
+            If FPS.FPSnum <= MaxFPS + 10 And FPS.FPSnum >= MaxFPS - 10 Then
                 MiniDraw = False
             Else
                 If FPS.FPSnum > MaxFPS Then
@@ -1301,13 +1296,12 @@ Configstart:
                     If shell <> -1 Then
                         Select Case shell
                             ' Shell types 1 to 3 fire a fixed config row from the shooter's
-                            ' position every 41, 31 or 201 logic ticks. Type 1 fires row 10, with
-                            ' ConfigStart used as a number.
+                            ' position every 41, 31 or 201 logic ticks.
                             Case 1
                                 DrawingFine(i).ShotWait += 1
                                 If DrawingFine(i).ShotWait > 40 Then
                                     DrawingFine(i).ShotWait = 0
-                                    AddDrawing(ConfigStart, x, y)
+                                    AddDrawing(10, x, y)
                                 End If
                             Case 2
                                 DrawingFine(i).ShotWait += 1
@@ -1426,7 +1420,7 @@ Configstart:
                                         DrawingFine(i).Num -= 1
                                     End If
 
-                                    AddDrawing(40, DrawingX(i), CInt(DrawingY(i) + ((DrawingFine(i).Num - 2) * ConfigStart)), -3, 0)
+                                    AddDrawing(40, DrawingX(i), CInt(DrawingY(i) + ((DrawingFine(i).Num - 2) * 10)), -3, 0)
                                     If DrawingFine(i).Num = 4 Then
                                         DrawingFine(i).Stage4BossFlag = True
                                     End If
@@ -1460,7 +1454,7 @@ Configstart:
                                 Dim x1 As Single = (1 * Cos(rad)) + (2 * Cos(1.6666666F * rad))
                                 Dim y1 As Single = (1 * Sin(rad)) + (2 * Sin(1.6666666F * rad))
                                 AddDrawing(58, 500 + (x1 * 60), 240 + (y1 * 60), , , , x1, y1, 50)
-                                DrawingFine(i).Angle += ConfigStart
+                                DrawingFine(i).Angle += 10
                             Case 17
                                 DrawingFine(i).WaitNum += 1
                                 If DrawingFine(i).WaitNum > 4 Then
@@ -1468,7 +1462,7 @@ Configstart:
                                     Dim rad As Double = ToRadian(DrawingFine(i).Angle)
                                     Dim x1 As Integer = 40 * Cos(rad)
                                     Dim y1 As Integer = 40 * Sin(rad)
-                                    DrawingFine(i).Angle += ConfigStart
+                                    DrawingFine(i).Angle += 10
                                     If DrawingFine(i).Angle > 360 Then
                                         DrawingFine(i).Angle -= 360
                                     End If
@@ -1500,7 +1494,7 @@ Configstart:
                                 Dim x1 As Single = (1.7F * Cos(rad)) + (1 * Cos(2.833333F * rad))
                                 Dim y1 As Single = (1.7F * Sin(rad)) + (1 * Sin(2.833333F * rad))
                                 AddDrawing(61, 500 + (x1 * 40), 240 + (y1 * 40), , , , x1, y1, 50)
-                                DrawingFine(i).Angle += ConfigStart
+                                DrawingFine(i).Angle += 10
                             Case 20
                                 BossAttack.Boss5Attack(i, drawFine, x, y, width, height, Px, Py)
                             ' Types 21, 22 and 23 end themselves by setting HP to 0 after 100, 50
@@ -1601,7 +1595,7 @@ Configstart:
 
                             If (Math.Abs(Px - x) < 50) And (Math.Abs(Py - y) < 50) Then
                                 DrawingOn(i) = False
-                                For ii As Integer = 1 To ConfigStart
+                                For ii As Integer = 1 To 10
                                     AddDrawing(16, x, y)
                                 Next
                             End If
@@ -1733,8 +1727,8 @@ Configstart:
                         Case 12
                             DrawingX(i) += DrawingFine(i).FrameX
                             DrawingY(i) += DrawingFine(i).FrameY
-                            If (Int(DrawingX(i)) <= drawFine.MoveFinishX + ConfigStart) And (Int(DrawingX(i)) >= drawFine.MoveFinishX - ConfigStart) _
-                               And (Int(DrawingY(i)) <= drawFine.MoveFinishY + ConfigStart) And (Int(DrawingY(i)) >= drawFine.MoveFinishY - ConfigStart) Then
+                            If (Int(DrawingX(i)) <= drawFine.MoveFinishX + 10) And (Int(DrawingX(i)) >= drawFine.MoveFinishX - 10) _
+                               And (Int(DrawingY(i)) <= drawFine.MoveFinishY + 10) And (Int(DrawingY(i)) >= drawFine.MoveFinishY - 10) Then
                                 While DrawingFine(i).Angle < 360
                                     DrawingFine(i).Angle += 40
                                     Dim rad As Double = ToRadian(DrawingFine(i).Angle)
@@ -2276,8 +2270,8 @@ Configstart:
             Dim curx As Integer
             Dim cury As Integer
             GetMousePoint(curx, cury)
-            DrawingX(cursor) = curx - ConfigStart
-            DrawingY(cursor) = cury - ConfigStart
+            DrawingX(cursor) = curx - 10
+            DrawingY(cursor) = cury - 10
             If GetMouseInput() Then
                 DrawingFine(cursor).Stage4BossFlag = True
             Else
@@ -2382,8 +2376,8 @@ Configstart:
             EndApp()
             GetMousePoint(curx, cury)
 
-            DrawingX(cursor) = curx - ConfigStart
-            DrawingY(cursor) = cury - ConfigStart
+            DrawingX(cursor) = curx - 10
+            DrawingY(cursor) = cury - 10
             If GetMouseInput() Then
                 DrawingFine(cursor).Stage4BossFlag = True
             Else
