@@ -259,8 +259,8 @@ Restart:
                         Case 4, 7
 
                         Case Else
-                            Config(ConfigTypeX, UBound(Config, 2)) = CSng(Config(ConfigTypeX, UBound(Config, 2)) / 5)
-                            Config(ConfigTypeY, UBound(Config, 2)) = CSng(Config(ConfigTypeY, UBound(Config, 2)) / 5)
+                            Config(ConfigTypeX, UBound(Config, 2)) = CSng(Config(ConfigTypeX, UBound(Config, 2)) / Vsc)
+                            Config(ConfigTypeY, UBound(Config, 2)) = CSng(Config(ConfigTypeY, UBound(Config, 2)) / Vsc)
                     End Select
                 End If
                 str = sr.ReadLine
@@ -425,7 +425,7 @@ Configstart:
         Next
         FPS.DrawDraw = 5
         If VelvetyScreen Then
-            FPS.DrawDraw = CInt(FPS.DrawDraw / 5)
+            FPS.DrawDraw = CInt(FPS.DrawDraw / Vsc)
         End If
         Do
             EndApp()
@@ -595,7 +595,7 @@ Configstart:
             Else
                 Pmove = 2
             End If
-            If VelvetyScreen Then Pmove /= 5
+            If VelvetyScreen Then Pmove /= Vsc
             ' Bounds are checked before the step, so the player can end up to one step past an
             ' edge.
             If CheckHitKey(KEY_INPUT_UP) And (Py > 0) Then AddPy(-Pmove)
@@ -753,10 +753,10 @@ Configstart:
         ' VelvetyScreen scales every caller-supplied speed to one fifth, like the player step and
         ' the config speeds scaled at load.
         If VelvetyScreen Then
-            TypeX /= 5
-            TypeY /= 5
-            Movex /= 5
-            MoveY /= 5
+            TypeX /= Vsc
+            TypeY /= Vsc
+            Movex /= Vsc
+            MoveY /= Vsc
         End If
         ' With Randoming each of the DrawingNum probes picks a random slot, and slots can repeat.
         ' The call can therefore return -1 while free slots remain.
@@ -1906,7 +1906,7 @@ Configstart:
                                 Case 0
                                     DrawingHP(i) -= CDbl(Config(ConfigDamege, DrawingConfig(num)))
                                     DrawingFine(i).AnimeNum = 2
-                                    DrawingFine(i).AnimePattern = 1
+                                    DrawingFine(i).AnimePattern = AnimeFlash
 
                                     ' Shots pass through hit-7 targets instead of being removed.
                                     If (ooo <> 7) Then DrawingOn(num) = False
