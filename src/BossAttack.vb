@@ -13,10 +13,10 @@ Module BossAttack
     Public Sub Boss3Attack(i As Integer, fine As Fine, x As Integer, y As Integer, width As Integer, height As Integer, px As Integer, py As Integer)
         If DrawingFine(i).MoveProperty <> 5 And DrawingFine(i).MoveProperty <> 1 Then
             DrawingFine(i).ShotWait += 1
-            Select Case Main.DrawingFine(i).MoveProperty
+            Select Case DrawingFine(i).MoveProperty
                 Case 2
                     ' With LibertyNum3 = 2 the threshold is 200, so one volley every 201 calls.
-                    If DrawingFine(i).ShotWait > 400 / Main.DrawingFine(i).LibertyNum3 Then
+                    If DrawingFine(i).ShotWait > 400 / DrawingFine(i).LibertyNum3 Then
                         DrawingFine(i).ShotWait = 0
                         Dim sy1 As Integer = 0
                         Dim sy2 As Integer = Int(Rnd() * 640)
@@ -24,7 +24,7 @@ Module BossAttack
                         ' Slope of a line from (0, sy2) to (640, a second random value). Shots are
                         ' placed on it; e.g. sy2 = 100 and 420 give 0.5, so x6 = 151 sits at y =
                         ' 175.5.
-                        Dim sy4 As Single = (CInt(Int(Rnd() * 640)) - sy2) / (sy3 - sy1)
+                        Dim sy4 As Single = (Int(Rnd() * 640) - sy2) / (sy3 - sy1)
                         Dim sy5 As Single = sy2 - sy1 * sy4
                         ' Five shots, at x = 1, 151, 301, 451 and 601.
                         For x6 = 1 To 640 Step 150
@@ -33,14 +33,14 @@ Module BossAttack
                         DrawingFine(i).ShotTrunNum += 1
                     End If
                 Case 3
-                    If DrawingFine(i).ShotWait > 50 - Main.DrawingFine(i).LibertyNum3 Then
+                    If DrawingFine(i).ShotWait > 50 - DrawingFine(i).LibertyNum3 Then
                         DrawingFine(i).ShotWait = 0
                         AddDrawing(36, 0, 1, 0, 0, 0, 0, 0, 0)
                         AddDrawing(37, 0, 24, 0, 0, 0, 0, 0, 0)
                         DrawingFine(i).ShotTrunNum += 1
                     End If
                 Case 4
-                    If DrawingFine(i).ShotWait > 60 / Main.DrawingFine(i).LibertyNum3 Then
+                    If DrawingFine(i).ShotWait > 60 / DrawingFine(i).LibertyNum3 Then
                         DrawingFine(i).ShotWait = 0
                         AddDrawing(32, 0, Int(Rnd() * 24) + 1, 0, 0, 0, 0, 0, 0)
                         DrawingFine(i).ShotTrunNum += 1
@@ -490,13 +490,13 @@ Module BossAttack
                                 Dim movey4 As Integer = 10 * Math.Sin(radi1)
                                 fine.Angle += 15
                                 Dim add As Integer = AddDrawing(96, 320 + movex4, 240 + movey4, 0, 0, 0, movex4 / 20, movey4 / 20, 50)
-                                If add <> -1 And Not add = -1 Then
+                                If add <> -1 Then
                                     If boss7list1.IndexOf(add) = -1 Then
                                         boss7list1.Add(add)
                                     End If
                                 End If
                                 add = AddDrawing(95, 630 + movex4, 240 + movey4, 0, 0, 0, movex4 / 5, 0.1, 50)
-                                If add <> -1 And Not add = -1 Then
+                                If add <> -1 Then
                                     If boss7list1.IndexOf(add) = -1 Then
                                         boss7list1.Add(add)
                                     End If
@@ -612,7 +612,7 @@ Module BossAttack
                                     Dim movey As Integer = 10 * Math.Sin(radi1)
                                     Dim add As Integer = AddDrawing(96, 320 + movex, 240 + movey, 0, 0, 0, movex / 5, movey / 5, 50)
                                     fine.Angle += 10
-                                    If add <> -1 And Not add = -1 Then
+                                    If add <> -1 Then
                                         If boss7list1.IndexOf(add) = -1 Then
                                             boss7list1.Add(add)
                                         End If

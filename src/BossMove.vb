@@ -141,7 +141,6 @@ Module BossMove
                     End While
                 End If
             Case 4
-                Radlus = 40
                 DrawingFine(i).ShotWait2 += 1
                 If DrawingFine(i).ShotWait2 > 60 Then
                     DrawingFine(i).ShotWait2 = 0

@@ -170,28 +170,22 @@ Restart:
                     Case "RandomSeed"
                         RandomSeed = text(1)
                     Case "DisplayMagnification"
-                        Dim value As Double = text(1)
                         ' Window settings from this file are applied before DxLib_Init below.
-                        SetWindowSizeExtendRate(value)
+                        SetWindowSizeExtendRate(text(1))
                     Case "FullScreenScalingMode"
-                        Dim value As Integer = text(1)
-                        DX.SetFullScreenScalingMode(value)
+                        SetFullScreenScalingMode(text(1))
                     Case "DefaultWaitNum"
-                        Dim value As Integer = text(1)
-                        DefaultWaitNum = value
-                        FPS.WaitNum = value
+                        DefaultWaitNum = text(1)
+                        FPS.WaitNum = DefaultWaitNum
                     Case "MaxFPS"
-                        Dim value As Integer = text(1)
-                        MaxFPS = value
+                        MaxFPS = text(1)
                     Case "DrawingNum"
-                        Dim value As Integer = text(1)
-                        DrawingNum = value
+                        DrawingNum = text(1)
                         ' Reallocates all per-drawing arrays to 0..DrawingNum, dropping their
                         ' contents.
                         SetDrawingNum()
                     Case "WindowMode"
-                        Dim value As Integer = text(1)
-                        ChangeWindowMode(value)
+                        ChangeWindowMode(text(1))
                     ' A matching value enables the F4 console and the debug overlay, and logs
                     ' Warning6.
                     Case "DeveloperPassWord"
@@ -203,13 +197,13 @@ Restart:
                     Case "AlwaysMiniDraw"
                         ' Numeric comparison: 1 turns the flag on, any other number turns it off,
                         ' and non-numeric text throws.
-                        MiniDraw = IIf(text(1) = 1, True, False)
+                        MiniDraw = text(1) = 1
                     Case "VelvetyScreen"
-                        VelvetyScreen = IIf(text(1) = 1, True, False)
+                        VelvetyScreen = text(1) = 1
                     Case "AlwaysRunFlag"
-                        SetAlwaysRunFlag(IIf(text(1) = 1, True, False))
+                        SetAlwaysRunFlag(text(1) = 1)
                     Case "Randoming"
-                        Randoming = IIf(text(1) = 1, True, False)
+                        Randoming = text(1) = 1
                         ErrorList.Add("Warning5:RandomingIsNotRecommendation")
                 End Select
                 str = sr.ReadLine
@@ -276,8 +270,7 @@ Restart:
             Do While str <> ""
                 i += 1
                 ReDim Preserve ConstConfig(i)
-                Dim st As String = str.Replace("VBCRLF", vbCrLf)
-                ConstConfig(i) = st
+                ConstConfig(i) = str.Replace("VBCRLF", vbCrLf)
                 str = sr.ReadLine
             Loop
         End Using
@@ -613,7 +606,7 @@ Configstart:
             ' Otherwise Pfight regains 1 whenever FrameCount is a multiple of 10.
             If Pnotfight <= 0 Then
 
-                If (CheckHitKey(KEY_INPUT_F) And (Pfight > 0 = True)) Then
+                If (CheckHitKey(KEY_INPUT_F) And (Pfight > 0)) Then
 
                     Pfight -= 1
                     Pinterval += 10
@@ -859,7 +852,7 @@ Configstart:
                         DrawingOn(selected) = False
                         For i2 As Integer = 1 To DrawingNum
                             Select Case Config(ConfigNumber, DrawingConfig(i2))
-                                Case = -1
+                                Case -1
 
                                 Case 26, 22
                                     DrawingFine(i2).Stage4BossFlag = False
@@ -999,11 +992,11 @@ Configstart:
                         DrawingOn(selected) = False
 
                         Dim x1 As Integer = 0
-                        Dim y1 As Integer = CInt(y * 20 - 20)
+                        Dim y1 As Integer = y * 20 - 20
                         Dim x2 As Integer = 640
                         Dim y2 As Integer = 640 - y * 20 - 20
-                        Dim slope As Single = CSng((y2 - y1) / (x2 - x1))
-                        Dim intercept As Single = CSng(y1 - (x1 * slope))
+                        Dim slope As Single = (y2 - y1) / (x2 - x1)
+                        Dim intercept As Single = y1 - (x1 * slope)
 
                         For i2 As Integer = 200 To 640 Step 50
                             AddDrawing(47, x1, y1, i2, (i2 * slope) + intercept)
@@ -1570,7 +1563,7 @@ Configstart:
                     If drawFine.AnimeNum > 0 Then
                         Select Case drawFine.AnimePattern
                             Case AnimeFlash
-                                DrawingFine(i).AnimeNoDraw = IIf(drawFine.AnimeNum Mod 2 = 0, True, False)
+                                DrawingFine(i).AnimeNoDraw = drawFine.AnimeNum Mod 2 = 0
                                 DrawingFine(i).AnimeNum -= 1
                         End Select
                     End If
@@ -1692,7 +1685,7 @@ Configstart:
                                 If Math.Abs(DrawingFine(i).LibertyNum1) > 100 Then
                                     DrawingFine(i).LibertyNum1 = IIf(DrawingFine(i).LibertyNum1 > 0, 100, -100)
                                     DrawingFine(i).LibertyNum2 = 0
-                                    DrawingFine(i).Stage4BossFlag = IIf(DrawingFine(i).Stage4BossFlag = True, False, True)
+                                    DrawingFine(i).Stage4BossFlag = Not DrawingFine(i).Stage4BossFlag
                                 End If
                             End If
 
@@ -1710,7 +1703,7 @@ Configstart:
                                 If Math.Abs(DrawingFine(i).LibertyNum1) > 100 Then
                                     DrawingFine(i).LibertyNum1 = IIf(DrawingFine(i).LibertyNum1 > 0, 100, -100)
                                     DrawingFine(i).LibertyNum2 = 0
-                                    DrawingFine(i).Stage4BossFlag = IIf(DrawingFine(i).Stage4BossFlag = True, False, True)
+                                    DrawingFine(i).Stage4BossFlag = Not DrawingFine(i).Stage4BossFlag
                                 End If
                             End If
                         Case 11
@@ -1826,13 +1819,13 @@ Configstart:
                     If hit <> 7 Then
 
 
-                        If hit = 3 Or hit = 5 Or hit = 7 Then
+                        If hit = 3 Or hit = 5 Then
                             If (x < 0) Or (x > 640) Or (y < 0) Or (y > 480) Then
                                 DrawingOn(i) = False
 
                             End If
                         Else
-                            If (x < -400) Or (x > (480 + 560)) Or (y < -400) Or (y > (240 + 640)) Then
+                            If (x < -400) Or (x > 640 + 400) Or (y < -400) Or (y > 480 + 400) Then
                                 DrawingOn(i) = False
 
                             End If
@@ -2151,8 +2144,7 @@ Configstart:
             Try
                 C = C.ToLower
                 C = C.Replace("nowmapnumber", MapNumber)
-                Dim strb(1) As String
-                strb = C.Split("=")
+                Dim strb() As String = C.Split("=")
 
                 Select Case strb(0)
                     Case "php"
@@ -2228,7 +2220,7 @@ Configstart:
 
         Select Case text
             Case "IMAGE1"
-                DxLibDLL.DX.DrawGraph(x, y, NyanCatPicture(pictureFine.PictureNum), 1)
+                DrawGraph(x, y, NyanCatPicture(pictureFine.PictureNum), 1)
                 pictureFine.Num += 1
 
                 If pictureFine.Num > 12 Then
@@ -2238,13 +2230,13 @@ Configstart:
                 End If
 
             Case "IMAGE2"
-                DxLibDLL.DX.DrawGraph(x, y, Tan, 1)
+                DrawGraph(x, y, Tan, 1)
             Case "IMAGE3"
-                DxLibDLL.DX.DrawGraph(x, y, Tan, 1)
+                DrawGraph(x, y, Tan, 1)
             Case "IMAGE4"
-                DxLibDLL.DX.DrawGraph(x, y, TeaShoot2, 0)
+                DrawGraph(x, y, TeaShoot2, 0)
             Case "IMAGE5"
-                DxLibDLL.DX.DrawGraph(x, y, GameOver, 0)
+                DrawGraph(x, y, GameOver, 0)
             Case Else
         End Select
     End Sub

@@ -27,8 +27,7 @@ Public Class ReplayFile
                 num = num + 1
                 tmp = "Replay" & num & ".dat"
             Loop
-            Dim savefile As String = savedir & tmp
-            sw = New IO.StreamWriter(savefile)
+            sw = New IO.StreamWriter(savedir & tmp)
             sw.WriteLine(Now())
             sw.WriteLine(RandomSeed & "," & DrawingNum) '各種乱数を再現する必要がある
             ' With -1 as the last position, a first frame away from (-1,-1) is written in full.
@@ -52,7 +51,7 @@ Public Class ReplayFile
             If readstr = "." Then
                 Main.Px = bux
                 Main.Py = buy
-                If (bubo = True) Then
+                If bubo Then
                     If FPS.FacingRight = False Then
                         AddDrawing(7, 0, 0, 0, 0, 0, 0, 0, 0)
                     Else
@@ -64,7 +63,7 @@ Public Class ReplayFile
                 Dim bu As String() = readstr.Split(",")
                 Main.Px = CSng(bu(0))
                 Main.Py = CSng(bu(1))
-                If (CBool(bu(2)) = True) Then
+                If CBool(bu(2)) Then
                     If FPS.FacingRight = False Then
                         AddDrawing(7, 0, 0, 0, 0, 0, 0, 0, 0)
                     Else
