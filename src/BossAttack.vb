@@ -18,17 +18,17 @@ Module BossAttack
                     ' With LibertyNum3 = 2 the threshold is 200, so one volley every 201 calls.
                     If DrawingFine(i).ShotWait > 400 / DrawingFine(i).LibertyNum3 Then
                         DrawingFine(i).ShotWait = 0
-                        Dim sy1 As Integer = 0
-                        Dim sy2 As Integer = Int(Rnd() * 640)
-                        Dim sy3 As Integer = 640
-                        ' Slope of a line from (0, sy2) to (640, a second random value). Shots are
-                        ' placed on it; e.g. sy2 = 100 and 420 give 0.5, so x6 = 151 sits at y =
-                        ' 175.5.
-                        Dim sy4 As Single = (Int(Rnd() * 640) - sy2) / (sy3 - sy1)
-                        Dim sy5 As Single = sy2 - sy1 * sy4
+                        Dim x1 As Integer = 0
+                        Dim y1 As Integer = Int(Rnd() * 640)
+                        Dim x2 As Integer = 640
+                        ' Slope of a line from (0, y1) to (640, a second random value). Shots are
+                        ' placed on it; e.g. y1 = 100 and 420 give 0.5, so targetX = 151 sits at
+                        ' y = 175.5.
+                        Dim slope As Single = (Int(Rnd() * 640) - y1) / (x2 - x1)
+                        Dim intercept As Single = y1 - x1 * slope
                         ' Five shots, at x = 1, 151, 301, 451 and 601.
-                        For x6 = 1 To 640 Step 150
-                            AddDrawing(44, sy1, sy2, x6, x6 * sy4 + sy5, 0, 0, 0, 0)
+                        For targetX = 1 To 640 Step 150
+                            AddDrawing(44, x1, y1, targetX, targetX * slope + intercept, 0, 0, 0, 0)
                         Next
                         DrawingFine(i).ShotTrunNum += 1
                     End If
@@ -185,33 +185,33 @@ Module BossAttack
     ''' curve vector. It uses Angle alone, so layering it with the other patterns doesn't shift
     ''' their phase.
     ''' </summary>
-    Private Sub Boss5AttackOfCycleOfComplex(fine As Fine, x As Integer, y As Integer, configer As Integer)
+    Private Sub Boss5AttackOfCycleOfComplex(fine As Fine, x As Integer, y As Integer, configNum As Integer)
         Dim radian As Double = ToRadian(fine.Angle)
         Dim movex As Single = 1.7F * Math.Cos(radian) + 1 * Math.Cos(2.833333F * radian)
         Dim movey As Single = 1.7F * Math.Sin(radian) + 1 * Math.Sin(2.833333F * radian)
-        AddDrawing(configer, x + movex * 40, y + movey * 40, 0, 0, 0, movex, movey, 50)
+        AddDrawing(configNum, x + movex * 40, y + movey * 40, 0, 0, 0, movex, movey, 50)
         fine.Angle += 10
     End Sub
     ''' <summary>
     ''' 15-degree steps give 24 shots per revolution. Uses Angle2 so it runs independently of the
     ''' curve patterns.
     ''' </summary>
-    Private Sub Boss5AttackOfCycleOfTrue(fine As Fine, x As Integer, y As Integer, configer As Integer)
+    Private Sub Boss5AttackOfCycleOfTrue(fine As Fine, x As Integer, y As Integer, configNum As Integer)
         Dim radian As Double = ToRadian(fine.Angle2)
         Dim movex As Integer = 40 * Math.Cos(radian)
         Dim movey As Integer = 40 * Math.Sin(radian)
-        AddDrawing(configer, x + movex, y + movey, 0, 0, 0, movex / 15, movey / 15, 0)
+        AddDrawing(configNum, x + movex, y + movey, 0, 0, 0, movex / 15, movey / 15, 0)
         fine.Angle2 += 15
     End Sub
     ''' <summary>
     ''' Ratio 1.4590164 (≈ 89/61). Each shot is aimed from its own spawn point toward the player,
     ''' the offset divided by 200.
     ''' </summary>
-    Private Sub Boss5AttackOfCycleOfComplexOfB(fine As Fine, x As Integer, y As Integer, configer As Integer, px As Integer, py As Integer)
+    Private Sub Boss5AttackOfCycleOfComplexOfB(fine As Fine, x As Integer, y As Integer, configNum As Integer, px As Integer, py As Integer)
         Dim radian As Double = ToRadian(fine.Angle3)
         Dim movex As Single = 22.25 * Math.Cos(radian) + 15.25 * Math.Cos(1.4590164F * radian)
         Dim movey As Single = 22.25 * Math.Sin(radian) + 15.25 * Math.Sin(1.4590164F * radian)
-        AddDrawing(configer, x + movex, y + movey, 0, 0, 0, (px - (movex + x)) / 200, (py - (movey + y)) / 200, 50)
+        AddDrawing(configNum, x + movex, y + movey, 0, 0, 0, (px - (movex + x)) / 200, (py - (movey + y)) / 200, 50)
         fine.Angle3 += 20
     End Sub
     Public Sub Boss7Attack(i As Integer, fine As Fine, x As Integer, y As Integer, width As Integer, height As Integer, px As Integer, py As Integer)
@@ -427,9 +427,9 @@ Module BossAttack
                                 End If
                             Case 4
                                 fine.ShotWait = 0
-                                Dim radi1 = fine.Angle2
-                                Dim movex4 As Integer = radi1 * Math.Cos(ToRadian(fine.Angle))
-                                Dim movey4 As Integer = radi1 * Math.Sin(ToRadian(fine.Angle))
+                                Dim radius = fine.Angle2
+                                Dim movex4 As Integer = radius * Math.Cos(ToRadian(fine.Angle))
+                                Dim movey4 As Integer = radius * Math.Sin(ToRadian(fine.Angle))
                                 Dim movex5 As Integer = 10 * Math.Cos(ToRadian(fine.Angle))
                                 Dim movey5 As Integer = 10 * Math.Sin(ToRadian(fine.Angle))
                                 fine.Angle += 15

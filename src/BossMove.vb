@@ -149,8 +149,8 @@ Module BossMove
                     ' The ring centre runs round a circle of radius 240 about point 320, 240,
                     ' moving 12 degrees per volley.
                     Dim C = ToRadian(DrawingFine(i).Angle3)
-                    Dim kaze = 240 * Math.Cos(C)
-                    Dim kaze2 = 240 * Math.Sin(C)
+                    Dim orbitX = 240 * Math.Cos(C)
+                    Dim orbitY = 240 * Math.Sin(C)
                     DrawingFine(i).Angle2 = 0
                     Radlus = 40
                     ' A step of 27 gives 14 bullets per ring, from 27 to 378 degrees.
@@ -159,7 +159,7 @@ Module BossMove
                         Rad = ToRadian(DrawingFine(i).Angle2)
                         xxx = Radlus * Math.Cos(Rad)
                         yyy = Radlus * Math.Sin(Rad)
-                        AddDrawing(28, (kaze + xxx) + 320, (kaze2 + yyy) + 240, 0, 0, 0, xxx / 15, yyy / 15, 0)
+                        AddDrawing(28, (orbitX + xxx) + 320, (orbitY + yyy) + 240, 0, 0, 0, xxx / 15, yyy / 15, 0)
                     End While
                     DrawingFine(i).ShotTrunNum += 1
                 End If

@@ -117,11 +117,11 @@ Module Main
     Private RetryNum As Integer
     Private ComeBackStart As Boolean
     Private OrangeGauge As Boolean
-    Private zz1 As Integer
-    Private zz2 As Integer
-    Private zz3 As Integer
-    Private zz4 As Integer
-    Private cgra As Integer
+    Private Slide1 As Integer
+    Private Slide2 As Integer
+    Private Slide3 As Integer
+    Private Slide4 As Integer
+    Private CursorPicture As Integer
     Private replay As ReplayFile
     Private replayBoolean As Boolean
     Private replayPath As String
@@ -240,10 +240,10 @@ Restart:
             Do While str <> ""
                 i += 1
                 ReDim Preserve Config(ConfigArr, i)
-                Dim texttext() As String = str.Split("\")
+                Dim fields() As String = str.Split("\")
 
                 For ii As Integer = 0 To ConfigArr
-                    Config(ii, UBound(Config, 2)) = texttext(ii).Replace("VBCRLF", vbCrLf)
+                    Config(ii, UBound(Config, 2)) = fields(ii).Replace("VBCRLF", vbCrLf)
 
                 Next
                 ' VelvetyScreen divides the per-tick speeds in columns 5 and 6 by 5. Start types 4
@@ -279,11 +279,11 @@ Restart:
         Tan = LoadGraph(AppPath() + "\Data\Picture\旦.bmp")
         TeaShoot2 = LoadGraph(AppPath() + "\Data\Picture\TeaShoot2.bmp")
         GameOver = LoadGraph(AppPath() + "\Data\Picture\GameOver.bmp")
-        zz1 = LoadGraph(AppPath() + "\Data\Picture\001.bmp")
-        zz2 = LoadGraph(AppPath() + "\Data\Picture\002.bmp")
-        zz3 = LoadGraph(AppPath() + "\Data\Picture\003.bmp")
-        zz4 = LoadGraph(AppPath() + "\Data\Picture\004.bmp")
-        cgra = LoadGraph(AppPath() + "\Data\Picture\cursor.bmp")
+        Slide1 = LoadGraph(AppPath() + "\Data\Picture\001.bmp")
+        Slide2 = LoadGraph(AppPath() + "\Data\Picture\002.bmp")
+        Slide3 = LoadGraph(AppPath() + "\Data\Picture\003.bmp")
+        Slide4 = LoadGraph(AppPath() + "\Data\Picture\004.bmp")
+        CursorPicture = LoadGraph(AppPath() + "\Data\Picture\cursor.bmp")
         ' StartMenu runs before the ReplayFile is created, because choosing a replay there sets
         ' replayBoolean and replayPath.
         StartMenu()
@@ -304,7 +304,7 @@ Restart:
                     GoTo Configstart
             End Select
         Next
-        DrawGraph(0, 0, zz2, 0)
+        DrawGraph(0, 0, Slide2, 0)
         For i As Integer = 1 To 300
             Select Case CheckHitKey(KEY_INPUT_SPACE)
                 Case 1
@@ -327,7 +327,7 @@ Restart:
                     GoTo Configstart
             End Select
         Next
-        DrawGraph(0, 0, zz1, 0)
+        DrawGraph(0, 0, Slide1, 0)
         For i As Integer = 1 To 300
             Select Case CheckHitKey(KEY_INPUT_SPACE)
                 Case 1
@@ -349,7 +349,7 @@ Restart:
                     GoTo Configstart
             End Select
         Next
-        DrawGraph(0, 0, zz3, 0)
+        DrawGraph(0, 0, Slide3, 0)
         For i As Integer = 1 To 300
             Select Case CheckHitKey(KEY_INPUT_SPACE)
                 Case 1
@@ -371,7 +371,7 @@ Restart:
                     GoTo Configstart
             End Select
         Next
-        DrawGraph(0, 0, zz4, 0)
+        DrawGraph(0, 0, Slide4, 0)
         For i As Integer = 1 To 300
             Select Case CheckHitKey(KEY_INPUT_SPACE)
                 Case 1
@@ -1162,15 +1162,15 @@ Configstart:
         If ThisIsDeveloper Then
 
             Dim p As Integer = FPS.BossAddress
-            Dim oo1 As Integer = -1
-            Dim oo2 As Integer = -1
-            Dim oo3 As Integer = -1
+            Dim shotTurnMax As Integer = -1
+            Dim libertyNum5 As Integer = -1
+            Dim moveProperty As Integer = -1
             Dim sosu As Integer = -1
             If p <> -1 And p <> 0 Then
                 If DrawingOn(p) Then
-                    oo2 = DrawingFine(p).LibertyNum5
-                    oo1 = DrawingFine(p).ShotTurnMaxNum
-                    oo3 = DrawingFine(p).MoveProperty
+                    libertyNum5 = DrawingFine(p).LibertyNum5
+                    shotTurnMax = DrawingFine(p).ShotTurnMaxNum
+                    moveProperty = DrawingFine(p).MoveProperty
                     sosu = DrawingFine(p).sosu2
                     p = DrawingFine(p).ShotTrunNum
                 End If
@@ -1180,7 +1180,7 @@ Configstart:
             DrawString(0, 75, "FPS:" + CStr(FPS.FPSnum) + "/" + CStr(MaxFPS) + "   Wait:" + CStr(FPS.WaitNum) + vbCrLf +
                               "MaxDrawing:" + CStr(MaxDrawing) + "    DrawingTime:" + CStr(DrawingTime) + vbCrLf +
                               "PHP:" + CStr(Php) + "    Pfight:" + CStr(Pfight) + vbCrLf +
-                              "STN:" + CStr(p) + "  STMN:" + CStr(oo1) + "  LN5:" + CStr(oo2) + "   MP:" + CStr(oo3) + vbCrLf +
+                              "STN:" + CStr(p) + "  STMN:" + CStr(shotTurnMax) + "  LN5:" + CStr(libertyNum5) + "   MP:" + CStr(moveProperty) + vbCrLf +
                               "LoadX:" + CStr(FPS.LoadX) + "  ScrollNum:" + CStr(FPS.ScrollNum) + "  SOSU2:" + CStr(sosu) + vbCrLf +
                               "PX:" + CStr(Px) + "  PY:" + CStr(Py) + vbCrLf +
                               "PX2:" + CStr(PX2) + "  PY2:" + CStr(PY2), FontColor)
@@ -1881,9 +1881,9 @@ Configstart:
         End Select
         For i As Integer = 1 To DrawingNum
             If DrawingOn(i) Then
-                Dim ooo As Integer = (Config(ConfigHit, DrawingConfig(i)))
+                Dim targetHit As Integer = Config(ConfigHit, DrawingConfig(i))
 
-                If (ooo = damagetype1) Or (ooo = damagetype2) Or (ooo = damagetype3) Or (ooo = damagetype4) Then
+                If (targetHit = damagetype1) Or (targetHit = damagetype2) Or (targetHit = damagetype3) Or (targetHit = damagetype4) Then
                     Dim x As Integer = CInt(DrawingX(i))
                     Dim y As Integer = CInt(DrawingY(i))
                     Dim h As Integer = Config(ConfigHeight, DrawingConfig(i))
@@ -1902,7 +1902,7 @@ Configstart:
                                     DrawingFine(i).AnimePattern = AnimeFlash
 
                                     ' Shots pass through hit-7 targets instead of being removed.
-                                    If (ooo <> 7) Then DrawingOn(num) = False
+                                    If (targetHit <> 7) Then DrawingOn(num) = False
                                 Case 1
 
                                     Php -= CDbl(Config(ConfigDamege, DrawingConfig(num)))

@@ -1,16 +1,16 @@
 Public Class ReplayFile
     Public Property ReadFinish As Boolean = False
     Public Property Time As String
-    Private rw As Boolean
+    Private reading As Boolean
     Private sw As IO.StreamWriter
     Private sr As IO.StreamReader
-    Private bux As Integer
-    Private buy As Integer
-    Private bubo As Boolean
-    Private fibo As Integer
+    Private lastX As Integer
+    Private lastY As Integer
+    Private lastShot As Boolean
+    Private lastFight As Integer
 
     Public Sub New(ReadOrWrite As Boolean, filename As String)
-        rw = ReadOrWrite
+        reading = ReadOrWrite
         If ReadOrWrite Then
             sr = New IO.StreamReader(filename)
             Time = sr.ReadLine()
@@ -31,15 +31,15 @@ Public Class ReplayFile
             sw.WriteLine(Now())
             sw.WriteLine(RandomSeed & "," & DrawingNum) '各種乱数を再現する必要がある
             ' With -1 as the last position, a first frame away from (-1,-1) is written in full.
-            bux = -1
-            buy = -1
+            lastX = -1
+            lastY = -1
         End If
         ' Recording and playback both start the random sequence from the seed the file holds.
         Rng = New Random(RandomSeed)
     End Sub
     '１フレーム分の処理を行う
     Public Sub NextFrame(Optional px As Integer = 0, Optional py As Integer = 0, Optional shot As Boolean = False, Optional fight As Integer = 0)
-        If rw Then
+        If reading Then
             Dim readstr As String = sr.ReadLine()
             '最終行だった場合
             If readstr = "" Then
@@ -49,16 +49,16 @@ Public Class ReplayFile
             ' A "." repeats the last full line, including the shot, so a held shot still adds its
             ' drawing every frame.
             If readstr = "." Then
-                Main.Px = bux
-                Main.Py = buy
-                If bubo Then
+                Main.Px = lastX
+                Main.Py = lastY
+                If lastShot Then
                     If FPS.FacingRight = False Then
                         AddDrawing(7, 0, 0, 0, 0, 0, 0, 0, 0)
                     Else
                         AddDrawing(19, 0, 0, 0, 0, 0, 0, 0, 0)
                     End If
                 End If
-                Pfight = fibo
+                Pfight = lastFight
             Else
                 Dim bu As String() = readstr.Split(",")
                 Main.Px = CSng(bu(0))
@@ -71,10 +71,10 @@ Public Class ReplayFile
                     End If
                 End If
                 Pfight = CInt(bu(3))
-                bux = CInt(bu(0))
-                buy = CInt(bu(1))
-                bubo = CBool(bu(2))
-                fibo = CInt(bu(3))
+                lastX = CInt(bu(0))
+                lastY = CInt(bu(1))
+                lastShot = CBool(bu(2))
+                lastFight = CInt(bu(3))
 
                 ' Only full lines can set Pnotfight; a "." frame leaves it unchanged.
                 If Pfight <= 0 And Pnotfight = 0 Then
@@ -84,14 +84,14 @@ Public Class ReplayFile
 
         Else
             ' Writes "." only when all four values match the last full line written.
-            If (bux = px And buy = py And shot = bubo And fight = fibo) Then
+            If (lastX = px And lastY = py And shot = lastShot And fight = lastFight) Then
                 sw.WriteLine(".")
             Else
                 sw.WriteLine(px & "," & py & "," & shot & "," & fight)
-                bux = px
-                buy = py
-                bubo = shot
-                fibo = fight
+                lastX = px
+                lastY = py
+                lastShot = shot
+                lastFight = fight
             End If
 
         End If
@@ -99,7 +99,7 @@ Public Class ReplayFile
     End Sub
     '終了処理
     Public Sub Finish()
-        If rw Then
+        If reading Then
             sr.Close()
         Else
             sw.Close()

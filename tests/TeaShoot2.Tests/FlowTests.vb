@@ -11,7 +11,7 @@ Public Class FlowTests
         Using game As New GameRun()
             Assert.True(Until(Function() GetValue(Of Boolean)("NoDrawHP")), "title menu")
             Assert.True(Click(285, 305, Function() Not GetValue(Of Boolean)("NoDrawHP")), "menu left")
-            Assert.All({"zz1", "zz2", "zz3", "zz4"}, Sub(slide) Assert.NotEqual(-1, GetValue(Of Integer)(slide)))
+            Assert.All({"Slide1", "Slide2", "Slide3", "Slide4"}, Sub(slide) Assert.NotEqual(-1, GetValue(Of Integer)(slide)))
             Thread.Sleep(2500)
             Assert.Equal(0, GetValue(Of Integer)("MapNumber"))
             Hold(DX.KEY_INPUT_SPACE)
